@@ -14,7 +14,8 @@ Public Class Form1
     Private IfGridRowdic As Dictionary(Of String, List(Of String))
     Public isxiugai1 As Boolean = False
     ''' <summary>
-    ''' Set while IfGrid_CellChange writes state text into other rows.
+    ''' Set while IfGrid_CellChange writes state text into other rows, and while AddIfGridRow
+    ''' copies a row.
     ''' </summary>
     Public IsnotCellChange As Boolean
     ''' <summary>
@@ -1203,6 +1204,7 @@ Public Class Form1
     ''' </summary>
     Private Sub ToolStripButton4_Click(sender As Object, e As EventArgs) Handles ToolStripButton4.Click
         Dim ntable As CtabRange = New CtabRange(IfGrid, IfGrid.ActiveCell.Row, 1)
+        IfGridRowdic.Remove(ntable.devname)
         Dim index As Integer = 0
         Dim nindex As Integer = 1
         For index999 As Integer = ntable.fr To ntable.lr
@@ -1218,6 +1220,9 @@ Public Class Form1
             If CInt(ntable.devname) - CInt(ntable1.devname) > 1 Then
                 nindex = ntable.devname
                 IfGrid.Cell(ntable.fr, ntable.fc).Text = CInt(ntable1.devname) + 1
+                ' The group's IfGridRowdic entry moves from its old number to its new one.
+                IfGridRowdic.Add(CInt(ntable1.devname) + 1, IfGridRowdic(nindex))
+                IfGridRowdic.Remove(nindex)
             Else
             End If
         Next
@@ -1305,6 +1310,9 @@ Public Class Form1
         Dim nstr As String = String.Empty
         Dim stindex1 As Integer
         Dim siddex As String
+        ' The new row is not merged into its group yet, so the copied state must not spread as if
+        ' the row were a group of its own.
+        IsnotCellChange = True
         For index As Integer = 0 To IfGrid.Cols - 1
             siddex = New CtabRange(IfGrid, stindex + 1, 1).devname
             valuesList = IfGridRowdic(siddex)
@@ -1316,6 +1324,7 @@ Public Class Form1
             End If
             nstr = $"{nstr},{IfGrid.Cell(stindex + 1, index).Text}"
         Next
+        IsnotCellChange = False
         IfGrid.Column(1).Locked = False
         IfGrid.Range(stindex, 1, stindex + 1, 1).Merge()
 
