@@ -57,6 +57,16 @@ Friend Module Ui
         Application.DoEvents()
     End Sub
 
+    ' The texts of column c in rows 1 to the last.
+    Public Function Texts(grd As FlexCell.Grid, c As Integer) As String()
+        Return Enumerable.Range(1, grd.Rows - 1).Select(Function(r) grd.Cell(r, c).Text).ToArray()
+    End Function
+
+    ' The group number of each row, read through CtabRange as the form reads it.
+    Public Function Groups(grd As FlexCell.Grid) As String()
+        Return Enumerable.Range(1, grd.Rows - 1).Select(Function(r) New CtabRange(grd, r, 1).devname).ToArray()
+    End Function
+
     ''' <summary>
     ''' Runs act while a timer closes the message box that it opens, and returns the box's texts,
     ''' or Nothing when no box opened.
