@@ -211,12 +211,13 @@ Public Class Form1Tests
             Press(form, "ToolStripButton4")
             Press(form, "ToolStripButton2")
             Assert.Equal("6", conditions.Cell(15, 1).Text)
-            Dim before = Enumerable.Range(1, 14).Select(Function(r) String.Join(",", Enumerable.Range(1, 19).Select(Function(c) conditions.Cell(r, c).Text))).ToArray()
+            Dim groups1To5 = Function() Enumerable.Range(1, 19).Select(Function(c) Texts(conditions, c).Take(14)).SelectMany(Function(texts) texts).ToArray()
+            Dim before = groups1To5()
             Click(conditions, 15, 1)
             Press(form, "ToolStripButton1")
             Assert.Equal({"1", "2"}, Texts(conditions, 2).Skip(14))
             Assert.Equal({"6", "6"}, Groups(conditions).Skip(14))
-            Assert.Equal(before, Enumerable.Range(1, 14).Select(Function(r) String.Join(",", Enumerable.Range(1, 19).Select(Function(c) conditions.Cell(r, c).Text))))
+            Assert.Equal(before, groups1To5())
         End Using
     End Sub
 
