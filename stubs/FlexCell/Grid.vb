@@ -405,7 +405,8 @@ Public Class Grid
     ' A merged block is drawn once, from its top-left cell, showing that cell's text.
     Private Sub DrawRow(g As Graphics, r As Integer, widths As Integer())
         For c As Integer = 0 To Cols - 1
-            If widths(c) = 0 OrElse Range(r, c, r, c).FirstRow <> r OrElse Range(r, c, r, c).FirstCol <> c Then Continue For
+            Dim block = Range(r, c, r, c)
+            If widths(c) = 0 OrElse block.FirstRow <> r OrElse block.FirstCol <> c Then Continue For
             Dim bounds = CellBounds(r, c)
             Dim cell = Me.Cell(r, c)
             Dim back As Color = If(cell.BackColor.IsEmpty, SystemColors.Window, cell.BackColor)
