@@ -1296,7 +1296,7 @@ Public Class Form1
     End Sub
     ''' <summary>
     ''' Inserts a copy of the active row above it in the same group and merges the group columns
-    ''' over the two rows. The copy is appended to the group's IfGridRowdic list, and conditions are
+    ''' over the two rows. The copy takes its place in the group's IfGridRowdic list, and conditions are
     ''' renumbered from the copied row's number up to the list count. Example: in a group with
     ''' conditions 1 and 2, copying 2 gives rows numbered 2 and 3. The active row's group must
     ''' already have an IfGridRowdic entry, or the lookup throws KeyNotFoundException.
@@ -1335,7 +1335,7 @@ Public Class Form1
 
         IfGrid.Column(1).Locked = True
         nstr = nstr.Remove(0, 1)
-        valuesList.Add(nstr)
+        valuesList.Insert(stindex1 - 1, nstr)
         For index As Integer = stindex1 To valuesList.Count
             IfGrid.Cell(stindex, 2).Text = index
             stindex += 1

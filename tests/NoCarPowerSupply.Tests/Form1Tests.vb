@@ -230,6 +230,8 @@ Public Class Form1Tests
             Click(conditions, 4, 1)
             Press(form, "ToolStripButton1")
             Assert.Equal({"1", "1", "1", "2", "3", "1", "1"}, Texts(conditions, 2))
+            Press(form, "ToolStripButton2")
+            Assert.Equal({"1", "2", "3", "3", "3", "4", "5", "6"}, Groups(conditions))
         End Using
     End Sub
 End Class
