@@ -929,10 +929,10 @@ Public Class Form1
     End Sub
 
     Private Sub PortTable_ButtonClick(ByVal Sender As Object, ByVal e As FlexCell.Grid.ButtonClickEventArgs) Handles PortTable.ButtonClick
-        Dim PoetAddr As Integer = -1
+        Dim PortAddr As Integer = -1
         ' A failed parse and a typed -1 both end at the message below.
-        If Not Integer.TryParse(PortTable.Cell(e.Row, 2).Text.Trim, PoetAddr) Then PoetAddr = -1
-        If PoetAddr = -1 Then
+        If Not Integer.TryParse(PortTable.Cell(e.Row, 2).Text.Trim, PortAddr) Then PortAddr = -1
+        If PortAddr = -1 Then
             MsgBox("请输入正确的端口地址！")
             Exit Sub
         End If
@@ -940,7 +940,7 @@ Public Class Form1
         ' Cols - 2 stops at column 7, leaving out button column 8. Column 0 is never sent.
         For index = 1 To PortTable.Cols - 2
             If index = 2 Then
-                nstr = $"{nstr}{PoetAddr},"
+                nstr = $"{nstr}{PortAddr},"
             Else
                 nstr = $"{nstr}{PortTable.Cell(e.Row, index).Text.Trim},"
             End If
@@ -1025,8 +1025,8 @@ Public Class Form1
         Else
             byteList.AddRange(BitConverter.GetBytes(CShort(CInt(strArray(5)))))
         End If
-        ' Empty or unknown unit text becomes 0 through GetGlossary8.
-        byteList.Add(GetGlossary8(strArray(6)))
+        ' Empty or unknown unit text becomes 0 through GetTimeUnitCode.
+        byteList.Add(GetTimeUnitCode(strArray(6)))
         If String.IsNullOrEmpty(strArray(3)) Then
             byteList.Add(0)
         Else
@@ -1038,19 +1038,19 @@ Public Class Form1
     ''' <summary>
     ''' Unit code: 秒 1, 分 2, 时 3. Anything else, including empty, is 0.
     ''' </summary>
-    Public Function GetGlossary8(sb As String) As Byte
-        Dim LoopStr As Byte = 0
-        Select Case sb
+    Public Function GetTimeUnitCode(timeunit As String) As Byte
+        Dim unitCode As Byte = 0
+        Select Case timeunit
             Case "秒"
-                LoopStr = 1
+                unitCode = 1
             Case "分"
-                LoopStr = 2
+                unitCode = 2
             Case "时"
-                LoopStr = 3
+                unitCode = 3
             Case Else
-                LoopStr = 0
+                unitCode = 0
         End Select
-        Return LoopStr
+        Return unitCode
     End Function
 
     '增加数据帧
@@ -1060,7 +1060,7 @@ Public Class Form1
         ' payload both buttons pass, bytes 6–9 read 01 00 01 00.
         Dim frameindex As Short = 1
         ' CShort throws OverflowException for more than 32767 payloads.
-        Dim framecout As Short = CShort(data.Count)
+        Dim framecount As Short = CShort(data.Count)
         Dim datalen1 As Integer = 0
         For Each sbytes In data
             datalen1 += sbytes.Length
@@ -1077,7 +1077,7 @@ Public Class Form1
             '添加当前帧
             DataLists.AddRange(BitConverter.GetBytes(frameindex))
             '添加总帧
-            DataLists.AddRange(BitConverter.GetBytes(framecout))
+            DataLists.AddRange(BitConverter.GetBytes(framecount))
             '添加数据区
             DataLists.AddRange(sbytes)
             ' The CRC covers the entire frame while bytes 4 and 5 are still zero, and is then
@@ -1160,14 +1160,14 @@ Public Class Form1
         byteList.Add(CByte(CInt(ntable.devname)))
         byteList.Add(CByte(CInt(IfGrid.Cell(e.Row, 2).Text.Trim)))
         byteList.AddRange(BitConverter.GetBytes(CShort(CInt(IfGrid.Cell(e.Row, 16).Text.Trim))))
-        byteList.Add(GetGlossary8(IfGrid.Cell(e.Row, 17).Text.Trim))
+        byteList.Add(GetTimeUnitCode(IfGrid.Cell(e.Row, 17).Text.Trim))
         For index As Integer = 4 To 8
             byteList.Add(CByte(GetNoCarDataKeyVal(IfGrid.Cell(e.Row, index).Text.Trim)))
         Next
         ntable = New CtabRange(IfGrid, e.Row, 18)
         byteList.AddRange(BitConverter.GetBytes(CShort(CInt(ntable.devname.Trim))))
         ntable = New CtabRange(IfGrid, e.Row, 19)
-        byteList.Add(GetGlossary8(ntable.devname.Trim))
+        byteList.Add(GetTimeUnitCode(ntable.devname.Trim))
         Return byteList.ToArray()
     End Function
 
@@ -1207,7 +1207,7 @@ Public Class Form1
         IfGridRowdic.Remove(ntable.devname)
         Dim index As Integer = 0
         Dim nindex As Integer = 1
-        For index999 As Integer = ntable.fr To ntable.lr
+        For row As Integer = ntable.fr To ntable.lr
             IfGrid.Row(ntable.lr - index).Delete()
             index += 1
         Next
@@ -1236,15 +1236,15 @@ Public Class Form1
     ''' rows after it become 4–8.
     ''' </summary>
     Private Sub ToolStripButton3_Click(sender As Object, e As EventArgs) Handles ToolStripButton3.Click
-        Dim ntable As String = IfGrid.Cell(IfGrid.ActiveCell.Row, 2).Text
-        If ntable.Equals("1") Then
+        Dim celltxt As String = IfGrid.Cell(IfGrid.ActiveCell.Row, 2).Text
+        If celltxt.Equals("1") Then
             Exit Sub
         End If
         Dim stindex = IfGrid.ActiveCell.Row
         ' Integer.Parse throws if column 2 does not hold a number.
         Dim index3 As Integer = Integer.Parse(IfGrid.Cell(stindex, 2).Text)
-        Dim ntable2 As CtabRange = New CtabRange(IfGrid, IfGrid.ActiveCell.Row, 1)
-        Dim valuesList = IfGridRowdic(ntable2.devname)
+        Dim ntable As CtabRange = New CtabRange(IfGrid, IfGrid.ActiveCell.Row, 1)
+        Dim valuesList = IfGridRowdic(ntable.devname)
         valuesList.RemoveAt(index3 - 1)
         IfGrid.Row(IfGrid.ActiveCell.Row).Delete()
         For index4 As Integer = index3 To valuesList.Count
@@ -1259,13 +1259,13 @@ Public Class Form1
     ''' </summary>
     Private Sub ToolStripButton2_Click(sender As Object, e As EventArgs) Handles ToolStripButton2.Click
         Dim ntable As CtabRange = New CtabRange(IfGrid, IfGrid.Rows - 1, 1)
-        Dim idex As Integer = CInt(ntable.devname) + 1
+        Dim groupNumber As Integer = CInt(ntable.devname) + 1
         Dim valuesList As List(Of String) = New List(Of String)()
         '添加显示行
         IfGrid.AddItem("", True)
         '添加条件组  
-        IfGrid.Cell(IfGrid.Rows - 1, 1).Text = $"{idex}"
-        IfGrid.Cell(IfGrid.Rows - 1, 1).Tag = $"{idex}"
+        IfGrid.Cell(IfGrid.Rows - 1, 1).Text = $"{groupNumber}"
+        IfGrid.Cell(IfGrid.Rows - 1, 1).Tag = $"{groupNumber}"
         '条件组序号1
         IfGrid.Cell(IfGrid.Rows - 1, 2).Text = 1
         IfGrid.Cell(IfGrid.Rows - 1, 3).Text = "有人至无人"
@@ -1285,10 +1285,10 @@ Public Class Form1
         IfGrid.Cell(IfGrid.Rows - 1, 17).Text = "秒"
         IfGrid.Cell(IfGrid.Rows - 1, 18).Text = "10"
         IfGrid.Cell(IfGrid.Rows - 1, 19).Text = "分"
-        valuesList.Add($"{idex},1,1,不判断,不判断,不判断,不判断,不判断,不判断,不判断,不判断,不判断,不判断,不判断,0,秒")
+        valuesList.Add($"{groupNumber},1,1,不判断,不判断,不判断,不判断,不判断,不判断,不判断,不判断,不判断,不判断,不判断,0,秒")
         ' Dictionary.Add throws ArgumentException if this group number already has an entry. The
         ' Integer key is stored in its string form.
-        IfGridRowdic.Add(idex, valuesList)
+        IfGridRowdic.Add(groupNumber, valuesList)
     End Sub
 
     Private Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1.Click
@@ -1309,13 +1309,13 @@ Public Class Form1
         Dim valuesList As List(Of String)
         Dim nstr As String = String.Empty
         Dim stindex1 As Integer
-        Dim siddex As String
+        Dim groupKey As String
         ' The new row is not merged into its group yet, so the copied state must not spread as if
         ' the row were a group of its own.
         IsnotCellChange = True
         For index As Integer = 0 To IfGrid.Cols - 1
-            siddex = New CtabRange(IfGrid, stindex + 1, 1).devname
-            valuesList = IfGridRowdic(siddex)
+            groupKey = New CtabRange(IfGrid, stindex + 1, 1).devname
+            valuesList = IfGridRowdic(groupKey)
             IfGrid.Cell(stindex, index).Text = IfGrid.Cell(stindex + 1, index).Text
             If index = 1 Then
                 IfGrid.Cell(stindex, index).Tag = New CtabRange(IfGrid, stindex + 1, 1).devname
