@@ -74,7 +74,6 @@ Public Class Form1
         PortTable.Column(1).Alignment = AlignmentEnum.MiddleLeft
         PortTable.Column(2).Alignment = AlignmentEnum.MiddleLeft
         PortTable.Column(3).Alignment = AlignmentEnum.MiddleLeft
-        PortTable.Column(7).Alignment = AlignmentEnum.MiddleLeft
 
         PortTable.Column(4).Alignment = AlignmentEnum.MiddleLeft
         PortTable.Column(5).Alignment = AlignmentEnum.MiddleLeft
@@ -702,7 +701,6 @@ Public Class Form1
     ''' units 秒, 分 and 时. These ranges fit the bytes and shorts GetPortInformation1 packs them into.
     ''' </summary>
     Private Sub PortTable_ComboDropDown(ByVal Sender As Object, ByVal e As FlexCell.Grid.ComboDropDownEventArgs) Handles PortTable.ComboDropDown
-        Dim Colname As String = PortTable.Cell(0, e.Col).Text
         Select Case e.Col
             Case 3, 4
                 PortTable.ComboBox(e.Col).Items.Clear()
@@ -737,9 +735,7 @@ Public Class Form1
             ' Copies the state to every row of the group found through CtabRange on column 1, so
             ' all conditions of a group share one state.
             rtable = New CtabRange(IfGrid, e.Row, 1)
-            Dim sr As Integer = rtable.fr
-            Dim er As Integer = rtable.lr
-            For index As Integer = sr To er
+            For index As Integer = rtable.fr To rtable.lr
                 IfGrid.Cell(index, e.Col).Text = "无人至有人"
             Next
             IsnotCellChange = False
@@ -750,9 +746,7 @@ Public Class Form1
             End If
             IsnotCellChange = True
             rtable = New CtabRange(IfGrid, e.Row, 1)
-            Dim sr As Integer = rtable.fr
-            Dim er As Integer = rtable.lr
-            For index As Integer = sr To er
+            For index As Integer = rtable.fr To rtable.lr
                 IfGrid.Cell(index, e.Col).Text = "有人至无人"
             Next
             IsnotCellChange = False
@@ -763,15 +757,12 @@ Public Class Form1
             End If
             IsnotCellChange = True
             rtable = New CtabRange(IfGrid, e.Row, 1)
-            Dim sr As Integer = rtable.fr
-            Dim er As Integer = rtable.lr
-            For index As Integer = sr To er
+            For index As Integer = rtable.fr To rtable.lr
                 IfGrid.Cell(index, e.Col).Text = "短暂离开"
             Next
-            Dim bocunz As Integer = rtable.fr
             ' Walks upward from the group's first row to row 1, turning earlier 长期离开 or 有人至无人 rows
             ' into 短暂离开.
-            For index As Integer = bocunz To 1 Step -1
+            For index As Integer = rtable.fr To 1 Step -1
                 If (IfGrid.Cell(index, e.Col).Text().Trim.Equals("长期离开") OrElse IfGrid.Cell(index, e.Col).Text().Trim.Equals("有人至无人")) Then
                     IfGrid.Cell(index, e.Col).Text = "短暂离开"
                 End If
@@ -801,14 +792,11 @@ Public Class Form1
             End If
             IsnotCellChange = True
             rtable = New CtabRange(IfGrid, e.Row, 1)
-            Dim sr As Integer = rtable.fr
-            Dim er As Integer = rtable.lr
-            For index As Integer = sr To er
+            For index As Integer = rtable.fr To rtable.lr
                 IfGrid.Cell(index, e.Col).Text = "长期离开"
             Next
-            Dim bocunz As Integer = rtable.fr
             ' Earlier 有人至无人 rows become 长期离开.
-            For index As Integer = bocunz To 1 Step -1
+            For index As Integer = rtable.fr To 1 Step -1
                 If IfGrid.Cell(index, e.Col).Text().Trim.Equals("有人至无人") Then
                     IfGrid.Cell(index, e.Col).Text = "长期离开"
                 End If
@@ -904,8 +892,6 @@ Public Class Form1
     ''' door options. Column 4 and columns 6–14 are sensor ports. The numeric columns offer 0–255.
     ''' </summary>
     Private Sub IfGrid_ComboDropDown(ByVal Sender As Object, ByVal e As FlexCell.Grid.ComboDropDownEventArgs) Handles IfGrid.ComboDropDown
-        Dim Colname As String = IfGrid.Cell(0, e.Col).Text
-
         If e.Col = 3 Then
             IfGrid.ComboBox(e.Col).Items.Clear()
             IfGrid.ComboBox(e.Col).Items.AddRange(New Object() {"无人至有人",
@@ -1061,9 +1047,7 @@ Public Class Form1
         Dim frameindex As Short = 1
         ' CShort throws OverflowException for more than 32767 payloads.
         Dim framecount As Short = CShort(data.Count)
-        Dim datalen1 As Integer = 0
         For Each sbytes In data
-            datalen1 += sbytes.Length
             Dim DataLists As List(Of Byte) = New List(Of Byte)()
             DataLists.Add(&HCC)
             DataLists.Add(&HC0)
