@@ -988,18 +988,18 @@ Public Class Form1
         byteList.Add(datacode)
         byteList.Add(2)
         byteList.Add(1)
-        ' CInt, CByte and CShort throw on non-numeric text or on values out of range (over 255 for
+        ' CByte and CShort throw on non-numeric text or on values out of range (over 255 for
         ' a byte, over 32767 for a short). The caller turns any exception into the failure
         ' message.
-        byteList.AddRange(BitConverter.GetBytes(CShort(CInt(strArray(1)))))
+        byteList.AddRange(BitConverter.GetBytes(CShort(strArray(1))))
         If String.IsNullOrEmpty(strArray(2)) Then
             byteList.Add(0)
         Else
-            byteList.Add(CByte(CInt(strArray(2))))
+            byteList.Add(CByte(strArray(2)))
         End If
         ' LoopAddr is the grid row number passed in by PortTable_ButtonClick, not the port address
         ' from column 2.
-        byteList.Add(CByte(CInt(LoopAddr)))
+        byteList.Add(CByte(LoopAddr))
         ' Any enable text other than empty or "0" is sent as 1.
         If String.IsNullOrEmpty(strArray(4)) OrElse strArray(4).Equals("0") Then
             byteList.Add(0)
@@ -1009,14 +1009,14 @@ Public Class Form1
         If String.IsNullOrEmpty(strArray(5)) OrElse strArray(5).Equals("0") Then
             byteList.AddRange(BitConverter.GetBytes(CShort(0)))
         Else
-            byteList.AddRange(BitConverter.GetBytes(CShort(CInt(strArray(5)))))
+            byteList.AddRange(BitConverter.GetBytes(CShort(strArray(5))))
         End If
         ' Empty or unknown unit text becomes 0 through GetTimeUnitCode.
         byteList.Add(GetTimeUnitCode(strArray(6)))
         If String.IsNullOrEmpty(strArray(3)) Then
             byteList.Add(0)
         Else
-            byteList.Add(CByte(CInt(strArray(3))))
+            byteList.Add(CByte(strArray(3)))
         End If
         Return byteList.ToArray()
     End Function
@@ -1099,10 +1099,9 @@ Public Class Form1
         ' 确保ICRCRegister是16位
         ICRCRegister = ICRCRegister And &HFFFF
 
-        ' After the mask the value is at most 65535, so the round trip through decimal text always
-        ' parses as UShort. BitConverter uses machine byte order, so on little-endian Windows the
-        ' low CRC byte comes first.
-        Dim crcBytes() As Byte = BitConverter.GetBytes(UShort.Parse(CStr(ICRCRegister)))
+        ' BitConverter uses machine byte order, so on little-endian Windows the low CRC byte comes
+        ' first.
+        Dim crcBytes() As Byte = BitConverter.GetBytes(CUShort(ICRCRegister))
         Return crcBytes
     End Function
 
@@ -1141,15 +1140,15 @@ Public Class Form1
         byteList.Add(CByte(GetNoCarDataKeyVal(IfGrid.Cell(e.Row, 3).Text.Trim)))
         ' A group number above 255, or one that is not numeric, throws here, and
         ' IfGrid_ButtonClick reports it as a failure.
-        byteList.Add(CByte(CInt(ntable.devname)))
-        byteList.Add(CByte(CInt(IfGrid.Cell(e.Row, 2).Text.Trim)))
-        byteList.AddRange(BitConverter.GetBytes(CShort(CInt(IfGrid.Cell(e.Row, 16).Text.Trim))))
+        byteList.Add(CByte(ntable.devname))
+        byteList.Add(CByte(IfGrid.Cell(e.Row, 2).Text.Trim))
+        byteList.AddRange(BitConverter.GetBytes(CShort(IfGrid.Cell(e.Row, 16).Text.Trim)))
         byteList.Add(GetTimeUnitCode(IfGrid.Cell(e.Row, 17).Text.Trim))
         For index As Integer = 4 To 8
             byteList.Add(CByte(GetNoCarDataKeyVal(IfGrid.Cell(e.Row, index).Text.Trim)))
         Next
         ntable = New CtabRange(IfGrid, e.Row, 18)
-        byteList.AddRange(BitConverter.GetBytes(CShort(CInt(ntable.devname.Trim))))
+        byteList.AddRange(BitConverter.GetBytes(CShort(ntable.devname.Trim)))
         ntable = New CtabRange(IfGrid, e.Row, 19)
         byteList.Add(GetTimeUnitCode(ntable.devname.Trim))
         Return byteList.ToArray()
